@@ -58,7 +58,7 @@ Public Class Backup
                 mysqldbmodified = File.GetLastWriteTime(mysqlDb)
             End If
 
-            Icon = My.Resources.Land_FX_light
+            Icon = My.Resources.DordeVex_light
             CenterToParent()
             MaximizeBox = False
             FormBorderStyle = FormBorderStyle.Fixed3D
