@@ -22,7 +22,8 @@ Friend Module Harness
 
     ''' <summary>
     ''' Drops the forms of an earlier test, closing each log writer first, and makes a new
-    ''' installation folder (dordevex.vlx, data\ibdata1) the current folder. Returns its path.
+    ''' installation folder (dordevex.vlx, data\ibdata1), in place of the last one, the current
+    ''' folder. Returns its path.
     ''' </summary>
     Public Function NewInstallation() As String
         For Each form As Object In {Forms.m_RestoreRun, Forms.m_Restore, Forms.m_BackupRun, Forms.m_Backup, Forms.m_Welcome}
@@ -33,7 +34,8 @@ Friend Module Harness
         Forms.BackupRun = Nothing
         Forms.Backup = Nothing
         Forms.Welcome = Nothing
-        Dim folder = Path.Combine(Path.GetTempPath(), "LocalDataMigrationTest", Guid.NewGuid().ToString("N"))
+        Dim folder = Path.Combine(Path.GetTempPath(), "LocalDataMigrationTest")
+        If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Directory.CreateDirectory(Path.Combine(folder, "data"))
         File.WriteAllText(Path.Combine(folder, "dordevex.vlx"), "")
         File.WriteAllText(Path.Combine(folder, "data", "ibdata1"), "")
@@ -53,6 +55,11 @@ Friend Module Harness
             If proc.ExitCode <> 0 Then Throw New Exception(command & " exited with " & proc.ExitCode)
             Return output
         End Using
+    End Function
+
+    ''' <summary>Runs statements in the MySQL stand-in's dordevex database and returns their rows.</summary>
+    Public Function Mysql(statements As String) As String
+        Return Shell("mysql --batch --skip-column-names dordevex", statements)
     End Function
 
     ''' <summary>Makes a new SQLite database at Welcome.sqliteDb from the given statements.</summary>
