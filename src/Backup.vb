@@ -363,7 +363,7 @@ Public Class Backup
 
             ' The driver name found by ODBCDriverCheck is placed inside the braces, so this must
             ' run after that check has set odbcDriver.
-            Dim ConnectionString As String = "DRIVER={" & odbcDriver & "};SERVER=localhost;DATABASE=landfx;" & "USER=ODBC;"
+            Dim ConnectionString As String = "DRIVER={" & odbcDriver & "};SERVER=localhost;DATABASE=dordevex;" & "USER=ODBC;"
             Dim Connection As New OdbcConnection(ConnectionString)
             Dim checklist As New List(Of String) From {"projects", "project_data"}
             Connection.Open()

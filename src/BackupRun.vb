@@ -320,10 +320,10 @@ Public Class BackupRun
             Using SW As StreamWriter = New StreamWriter(File.Create(configfile))
                 ' The database path is fixed here and does not come from strPath.
                 SW.WriteLine(".open C:/ProgramData/DordeVex/data/dordevex.db")
-                ' .output stays in effect until changed, so the full .dump goes to the SQLite
-                ' file. Both selects below go to the MySQL file.
+                ' .output stays in effect until changed, so the data-only .dump (INSERTs, no
+                ' table definitions) goes to the SQLite file. Both selects below go to the MySQL file.
                 SW.WriteLine(".output " & str1 & "/DordeVexDumpSQLite.sql")
-                SW.WriteLine(".dump")
+                SW.WriteLine(".dump --data-only")
 
                 ' .mode insert must come before each select; it writes INSERT statements naming
                 ' that table.
@@ -354,7 +354,7 @@ Public Class BackupRun
         Dim sqlite3 As New Process
         sqlite3.StartInfo.FileName = "cmd.exe"
         sqlite3.StartInfo.UseShellExecute = False
-        sqlite3.StartInfo.WorkingDirectory = temp & "\"
+        sqlite3.StartInfo.WorkingDirectory = temp
         sqlite3.StartInfo.CreateNoWindow = True
         sqlite3.StartInfo.RedirectStandardInput = True
         sqlite3.StartInfo.RedirectStandardOutput = True

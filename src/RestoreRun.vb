@@ -351,7 +351,7 @@ Public Class RestoreRun
             sqliteProc.StartInfo.FileName = "cmd.exe"
             sqliteProc.StartInfo.UseShellExecute = False
             'Using working directory to locate sqlite executable
-            sqliteProc.StartInfo.WorkingDirectory = sqliteWorkingDir & "\"
+            sqliteProc.StartInfo.WorkingDirectory = sqliteWorkingDir
             sqliteProc.StartInfo.CreateNoWindow = True
             sqliteProc.StartInfo.RedirectStandardInput = True
             sqliteProc.StartInfo.RedirectStandardOutput = True

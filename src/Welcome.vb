@@ -284,6 +284,8 @@ Public Class Welcome
                 End If
                 lfxCopy = strPath & "\DordeVexCopy"
                 mysqlDb = strPath & "\data\ibdata1"
+                dbExportMysql = Path.Combine(lfxCopy, "DordeVexDumpMySQL.sql")
+                dbExportSqlite = Path.Combine(lfxCopy, "DordeVexDumpSQLite.sql")
             End If
 
             If Not File.Exists(strPath & "\" & vlx) Then
