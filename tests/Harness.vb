@@ -21,11 +21,12 @@ Friend Module Harness
     Public ReadOnly Property Stubs As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../../stubs"))
 
     ''' <summary>
-    ''' Drops the forms of an earlier test, closing each log writer first, and makes a new
-    ''' installation folder (dordevex.vlx, data\ibdata1), in place of the last one, the current
-    ''' folder. Returns its path.
+    ''' Drops the forms of an earlier test, closing each log writer first, and its answers still
+    ''' waiting, and makes a new installation folder (dordevex.vlx, data\ibdata1), in place of the
+    ''' last one, the current folder. Returns its path.
     ''' </summary>
     Public Function NewInstallation() As String
+        If answerer IsNot Nothing AndAlso Not answerer.HasExited Then answerer.Kill()
         For Each form As Object In {Forms.m_RestoreRun, Forms.m_Restore, Forms.m_BackupRun, Forms.m_Backup, Forms.m_Welcome}
             If form IsNot Nothing Then form.appLog.Close()
         Next
@@ -70,19 +71,25 @@ Friend Module Harness
         Shell("sqlite3 '" & db & "'", statements)
     End Sub
 
+    Private answerer As Process
+
     ''' <summary>
     ''' Answers the message boxes to come as a user would: clicks the buttons named, in turn, each
-    ''' once it shows.
+    ''' once it shows. Then it closes any message box that a failure brings up, so that the test goes
+    ''' on to fail rather than wait.
     ''' </summary>
     Public Sub Answer(ParamArray buttons As String())
         Dim info As New ProcessStartInfo("bash", "-s " & String.Join(" ", buttons)) With {.UseShellExecute = False, .RedirectStandardInput = True}
-        Dim proc = Process.Start(info)
-        proc.StandardInput.Write(
+        answerer = Process.Start(info)
+        answerer.StandardInput.Write(
             "for name; do" & vbLf &
             "  for i in $(seq 600); do id=$(xdotool search --onlyvisible --name ""^$name$"" | head -n 1); [ -n ""$id"" ] && break; sleep 0.1; done" & vbLf &
             "  sleep 0.3; xdotool mousemove --window ""$id"" 5 5 click 1; sleep 0.7" & vbLf &
+            "done" & vbLf &
+            "while kill -0 $PPID; do" & vbLf &
+            "  id=$(xdotool search --onlyvisible --name '^OK$' | head -n 1); [ -n ""$id"" ] && xdotool mousemove --window ""$id"" 5 5 click 1; sleep 0.5" & vbLf &
             "done" & vbLf)
-        proc.StandardInput.Close()
+        answerer.StandardInput.Close()
     End Sub
 
     ''' <summary>Lets the form's messages run until its background worker has finished.</summary>

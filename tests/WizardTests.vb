@@ -1,0 +1,47 @@
+Imports System.IO
+Imports Xunit
+
+Public Class WizardTests
+    <Fact>
+    Sub CheckBackupChoosesBackupWithoutBothDumps()
+        NewInstallation()
+        Forms.Welcome.appLog.Close()
+        Forms.Welcome.LocateInstallation()
+        Assert.True(Forms.Welcome.CheckBackup())
+
+        Directory.CreateDirectory(Forms.Welcome.lfxCopy)
+        File.WriteAllText(Forms.Welcome.dbExportSqlite, "")
+        Forms.Welcome.isBackup = False
+        Assert.True(Forms.Welcome.CheckBackup())
+        Assert.False(Forms.Welcome.isRestore)
+    End Sub
+
+    <Fact>
+    Sub TypedFolderWithABackupOffersItsRestore()
+        Dim folder = NewInstallation()
+        Directory.CreateDirectory(Path.Combine(folder, "DordeVexCopy"))
+        File.WriteAllText(Path.Combine(folder, "DordeVexCopy", "DordeVexDumpMySQL.sql"), "")
+        File.WriteAllText(Path.Combine(folder, "DordeVexCopy", "DordeVexDumpSQLite.sql"), "")
+        Forms.Welcome.appLog.Close()
+        Forms.Welcome.TextBox1.Text = folder
+
+        Assert.True(Forms.Welcome.CheckTextBox())
+        Answer("Yes", "No", "Yes")
+        Assert.False(Forms.Welcome.CheckBackup())
+
+        Assert.True(Forms.Welcome.isRestore)
+        Assert.True(Forms.Welcome.isSingle)
+    End Sub
+
+    <Fact>
+    Sub TypedFolderWithoutTheVlxIsRejected()
+        Dim folder = NewInstallation()
+        File.Delete(Path.Combine(folder, "dordevex.vlx"))
+        Forms.Welcome.appLog.Close()
+        Forms.Welcome.TextBox1.Text = folder
+
+        Answer("OK")
+        Assert.False(Forms.Welcome.CheckTextBox())
+        Assert.Equal("", Forms.Welcome.strPath)
+    End Sub
+End Class
