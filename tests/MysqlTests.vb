@@ -17,6 +17,21 @@ Public Class MysqlTests
     End Sub
 
     <Fact>
+    Sub WithoutItsDataFileMysqlGivesWayToSqlite()
+        Dim folder = NewInstallation()
+        File.Delete(Path.Combine(folder, "data", "ibdata1"))
+        NewSqliteDb(ProjectsTable)
+        Forms.Welcome.appLog.Close()
+        Forms.Welcome.LocateInstallation()
+
+        Answer("No", "OK")
+        Forms.Welcome.DBSearch()
+
+        Assert.False(Forms.Welcome.mysqlInst)
+        Assert.Null(Forms.Welcome.mysqlDb)
+    End Sub
+
+    <Fact>
     Sub BackupExportsTheDatabaseIntoBothDumps()
         Dim folder = NewInstallation()
         NewSqliteDb(ProjectsTable)

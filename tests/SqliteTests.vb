@@ -13,7 +13,8 @@ Public Class SqliteTests
     <Fact>
     Sub BackupDumpsTheDatabaseAndCopiesTheContent()
         Dim folder = NewInstallation()
-        WriteFiles(folder, "Admin/a.txt", "admin", "Blocks/trees/oak.dwg", "oak", "_install_.xml", "<install/>")
+        WriteFiles(folder, "Admin/a.txt", "admin", "Blocks/trees/oak.dwg", "oak", "_install_.xml", "<install/>",
+                   "DordeVexCopy/Fonts/stale.shx", "from an earlier backup")
         ' The backup takes a database of 15000 bytes or less as empty.
         NewSqliteDb(ProjectsTable & ProjectDataTable & Rows & "INSERT INTO project_data (data_remarks) VALUES (hex(zeroblob(8000)));")
         Forms.Welcome.Show()
@@ -21,7 +22,7 @@ Public Class SqliteTests
         Forms.Backup.Show()
         Assert.Equal("SQLITE", Forms.Backup.dbSelection)
 
-        Answer("OK")
+        Answer("Yes", "OK")
         Forms.Backup.NextButton_Click(Nothing, EventArgs.Empty)
         WaitFor(Forms.BackupRun.BackgroundWorker1)
 
