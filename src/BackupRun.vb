@@ -320,8 +320,8 @@ Public Class BackupRun
             Using SW As StreamWriter = New StreamWriter(File.Create(configfile))
                 ' The database path is fixed here and does not come from strPath.
                 SW.WriteLine(".open C:/ProgramData/DordeVex/data/dordevex.db")
-                ' .output stays in effect until changed, so the data-only .dump (INSERTs, no
-                ' table definitions) goes to the SQLite file. Both selects below go to the MySQL file.
+                ' .output stays in effect until changed, so the data-only .dump (INSERTs, no table
+                ' definitions) goes to the SQLite file. Both selects below go to the MySQL file.
                 SW.WriteLine(".output " & str1 & "/DordeVexDumpSQLite.sql")
                 SW.WriteLine(".dump --data-only")
 
