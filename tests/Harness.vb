@@ -86,7 +86,7 @@ Friend Module Harness
             "  for i in $(seq 600); do id=$(xdotool search --onlyvisible --name ""^$name$"" | head -n 1); [ -n ""$id"" ] && break; sleep 0.1; done" & vbLf &
             "  sleep 0.3; xdotool mousemove --window ""$id"" 5 5 click 1; sleep 0.7" & vbLf &
             "done" & vbLf &
-            "while kill -0 $PPID; do" & vbLf &
+            "while kill -0 $PPID 2>/dev/null; do" & vbLf &
             "  id=$(xdotool search --onlyvisible --name '^OK$' | head -n 1); [ -n ""$id"" ] && xdotool mousemove --window ""$id"" 5 5 click 1; sleep 0.5" & vbLf &
             "done" & vbLf)
         answerer.StandardInput.Close()
