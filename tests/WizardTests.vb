@@ -44,4 +44,26 @@ Public Class WizardTests
         Assert.False(Forms.Welcome.CheckTextBox())
         Assert.Equal("", Forms.Welcome.strPath)
     End Sub
+
+    <Fact>
+    Sub BackupsBackShowsWelcomeAndCancelAnsweredNoStays()
+        NewInstallation()
+        ' The backup takes a database of 15000 bytes or less as empty.
+        NewSqliteDb(ProjectsTable & "INSERT INTO projects (project_descrip) VALUES (hex(zeroblob(8000)));")
+        Dim welcome = Forms.Welcome
+        welcome.Show()
+        Answer("No")
+        welcome.NextButton.PerformClick()
+        Dim backup = Forms.Backup
+        Assert.True(backup.Visible)
+        Assert.False(welcome.Visible)
+
+        Answer("No")
+        backup.CancellationButton.PerformClick()
+        Assert.True(backup.Visible)
+
+        backup.backButton.PerformClick()
+        Assert.True(welcome.Visible)
+        Assert.True(backup.IsDisposed)
+    End Sub
 End Class
