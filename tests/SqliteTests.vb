@@ -67,4 +67,25 @@ Public Class SqliteTests
         Assert.Equal("oak", File.ReadAllText(Path.Combine(folder, "Blocks", "trees", "oak.dwg")))
         Assert.Equal("<install/>", File.ReadAllText(Path.Combine(folder, "_install_.xml")))
     End Sub
+
+    <Fact>
+    Sub RestoreFromADumpThatIsNotSqlLogsTheExitCodeAndCopiesNothingBack()
+        Dim folder = NewInstallation()
+        WriteFiles(folder, "Admin/a.txt", "old",
+                   "DordeVexCopy/DordeVexDumpMySQL.sql", Rows, "DordeVexCopy/DordeVexDumpSQLite.sql", "not SQL",
+                   "DordeVexCopy/Admin/a.txt", "admin")
+        NewSqliteDb(ProjectsTable)
+        Forms.Welcome.appLog.Close()
+
+        ' The program ends at the failure's message box, from the restore's worker thread: it runs in
+        ' a process of its own, as the user starts it.
+        Answer("Yes", "No", "Yes", "Next", "Restore", "Yes", "OK")
+        Dim program = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppContext.BaseDirectory, "LocalDataMigration.exe") & """") With {.UseShellExecute = False})
+        Dim ended = program.WaitForExit(60000)
+        If Not ended Then program.Kill()
+        Assert.True(ended)
+
+        Assert.Contains("SQLite database restore process exited with Exit Code: 1", File.ReadAllText(Forms.Welcome.logfile))
+        Assert.Equal("old", File.ReadAllText(Path.Combine(folder, "Admin", "a.txt")))
+    End Sub
 End Class
