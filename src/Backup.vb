@@ -185,6 +185,7 @@ Public Class Backup
                             appLog.WriteLine(Now() & " | No MySQL ODBC Driver was found on this system, unable to continue using MySQL")
                             appLog.Close()
                             Application.Exit()
+                            Exit Sub
 
                     End Select
 
@@ -276,7 +277,9 @@ Public Class Backup
 
             ' ToString returns the full key path, which ends in the driver name, so the search
             ' text is matched against that path. The match is case-sensitive.
-            RegValueName = baseReg2.OpenSubKey(subkey, False).ToString
+            Using driverKey As RegistryKey = baseReg2.OpenSubKey(subkey, False)
+                RegValueName = driverKey.ToString
+            End Using
 
             If RegValueName <> "" Then 'perform a loop to find a subkey with the figure                
 
@@ -289,6 +292,9 @@ Public Class Backup
             End If
 
         Next
+        baseReg2.Close()
+        baseReg.Close()
+        odbcreg.Close()
 
         Return odbcDriver
 

@@ -73,6 +73,7 @@ Public Class Restore
                             appLog.WriteLine(Now() & " | No MySQL ODBC Driver was found on this system, unable to continue using MySQL")
                             appLog.Close()
                             Application.Exit()
+                            Exit Sub
                     End Select
                 End If
             End If
@@ -108,11 +109,12 @@ Public Class Restore
                 Me.RestoreDBFoundlbl.Text = "Ready to restore to MySQL for a Multi-User installation"
                 Me.DateModifiedFieldlbl.Text = File.GetLastWriteTime(mysqlDb)
             Else
-                MsgBox("In order to restore to a Multi-User setup a MySQL installation is required but cannot be found on this system. Click OK to be taken to the F/X Server Multi-User installation guide to correct this issue.", MsgBoxStyle.OkCancel, "No MySQL Installation Found")
-                appLog = My.Computer.FileSystem.OpenTextFileWriter(logFile, True)
-                appLog.WriteLine(Now() & " | No MySQL Server installation was found on the destination system. Bringing up a webpage for the user to instal the Multi-User version of F/X Server")
-                appLog.Close()
-                Process.Start("https://www.dordevex.com/_web_process_.php?q=HELP&dest=X17")
+                If MsgBox("In order to restore to a Multi-User setup a MySQL installation is required but cannot be found on this system. Click OK to be taken to the F/X Server Multi-User installation guide to correct this issue.", MsgBoxStyle.OkCancel, "No MySQL Installation Found") = MsgBoxResult.Ok Then
+                    appLog = My.Computer.FileSystem.OpenTextFileWriter(logFile, True)
+                    appLog.WriteLine(Now() & " | No MySQL Server installation was found on the destination system. Bringing up a webpage for the user to instal the Multi-User version of F/X Server")
+                    appLog.Close()
+                    Process.Start("https://www.dordevex.com/_web_process_.php?q=HELP&dest=X17")
+                End If
                 Application.Exit()
             End If
 
@@ -151,7 +153,9 @@ Public Class Restore
         For Each subkeyName In x64BaseOpenbaseKey2.GetSubKeyNames()
             ' RegistryKey.ToString returns the full key path, so the test below sees the subkey
             ' name prefixed by its parents.
-            subKeyCheck = x64BaseOpenbaseKey2.OpenSubKey(subkeyName, False).ToString()
+            Using driverKey As RegistryKey = x64BaseOpenbaseKey2.OpenSubKey(subkeyName, False)
+                subKeyCheck = driverKey.ToString()
+            End Using
 
             If subKeyCheck <> "" Then
                 Dim s As String = "MySQL ODBC"
@@ -160,6 +164,8 @@ Public Class Restore
                 End If
             End If
         Next
+        x64BaseOpenbaseKey2.Close()
+        x64BaseOpenBaseKEy.Close()
 
         Return odbcDriver
     End Function
