@@ -119,10 +119,16 @@ Public Class Welcome
     Public Sub BrowseButton_Click(sender As Object, e As EventArgs) Handles BrowseButton.Click
         ' Cleared first so a cancel from an earlier browse does not end the dialog loop in
         ' LocateInstallation at once. It is cleared again afterwards so this cancel does not carry
-        ' over either.
+        ' over either. A folder found by this browse is checked for a backup and its databases,
+        ' as Load does.
         browseCancel = False
+        Dim found = lfxInst
         LocateInstallation()
         browseCancel = False
+        If lfxInst = True And found = False Then
+            CheckBackup()
+            DBSearch()
+        End If
     End Sub
 
     ''' <summary>
@@ -350,8 +356,8 @@ Public Class Welcome
                 For Each item In mysqlInstReg
                     If item.ToString.Contains("MySQL Server") Then
                         Dim RegKey As Microsoft.Win32.RegistryKey = Registry.LocalMachine.OpenSubKey(Path.Combine("SOFTWARE\WOW6432Node\MySQL AB", item))
-                        Dim RegValue = RegKey.GetValue("Location")
-                        If RegKey IsNot Nothing Then
+                        Dim RegValue = RegKey?.GetValue("Location")
+                        If RegValue IsNot Nothing Then
                             ' The trailing backslash is trimmed so Path.Combine below yields paths
                             ' like ...\bin\mysql.exe.
                             mysqlInstPath = RegValue.ToString.TrimEnd("\")

@@ -66,4 +66,20 @@ Public Class WizardTests
         Assert.True(welcome.Visible)
         Assert.True(backup.IsDisposed)
     End Sub
+
+    <Fact>
+    Sub FolderBrowsedToAfterACancelIsCheckedForABackup()
+        Dim folder = NewInstallation()
+        NewSqliteDb(ProjectsTable)
+        Environment.CurrentDirectory = Path.GetDirectoryName(folder)
+        Forms.Welcome.FolderBrowserDialog1.SelectedPath = folder
+
+        ' OK to browse, Cancel in the dialog; then Browse: OK to browse, OK for the folder.
+        Answer("OK", "Cancel", "OK", "OK")
+        Forms.Welcome.Show()
+        Forms.Welcome.BrowseButton.PerformClick()
+
+        Assert.Equal(folder, Forms.Welcome.strPath)
+        Assert.True(Forms.Welcome.isBackup)
+    End Sub
 End Class
