@@ -33,15 +33,6 @@ Public Class BackupRun
             ' the file in append mode and closes it again.
             appLog.Close()
 
-            'if mysql.csv or sqlite.csv exist, delete
-            If File.Exists(dbExportMysql) Then
-                File.Delete(dbExportMysql)
-            End If
-
-            If File.Exists(dbExportSqlite) Then
-                File.Delete(dbExportSqlite)
-            End If
-
             'Verify if NorvoRo exists in selected directory
             If Not File.Exists(Path.Combine(strPath, vlx)) Then
                 MsgBox("There appears to be some missing files in the selected NorvoRo directory, please verify this is a valid installation or select a new location.")
@@ -68,7 +59,18 @@ Public Class BackupRun
                         Me.Close()
                         ' This relaunches the whole program, not just this form.
                         Application.Restart()
+                        Exit Sub
                 End Select
+            End If
+
+            ' Only after the question, so that No keeps the earlier backup's dumps.
+            'if mysql.csv or sqlite.csv exist, delete
+            If File.Exists(dbExportMysql) Then
+                File.Delete(dbExportMysql)
+            End If
+
+            If File.Exists(dbExportSqlite) Then
+                File.Delete(dbExportSqlite)
             End If
 
             'Add slight delay before performing second directory exists to prevent race conditions
@@ -98,7 +100,8 @@ Public Class BackupRun
                 ' entry in folders starts with a backslash or strPath ends with one; the same rule
                 ' applies to lfxCopy in the copy step.
                 If IO.Directory.Exists(strPath & item) Then
-                    xFilesCount += IO.Directory.GetFiles(strPath & item, "*.*", SearchOption.AllDirectories).Length
+                    ' One more for the folder itself, which the copy step counts too.
+                    xFilesCount += IO.Directory.GetFiles(strPath & item, "*.*", SearchOption.AllDirectories).Length + 1
                 End If
             Next
 
@@ -258,6 +261,7 @@ Public Class BackupRun
             mysql32.WaitForExit()
 
             If mysql32.ExitCode <> 0 Then
+            BackgroundWorker1.CancelAsync()
                 appLog = My.Computer.FileSystem.OpenTextFileWriter(logfile, True)
                 appLog.WriteLine(Now & " | MySQL database backup failed with Exit Code:" & mysql32.ExitCode)
                 appLog.Close()
@@ -299,7 +303,7 @@ Public Class BackupRun
 
 
         Catch ex As Exception
-            ' This catch does not exit, so execution continues to writing the config file.
+            ' Without the helper there is nothing to run: the backup stops here, cancelled.
             BackgroundWorker1.CancelAsync()
             appLog = My.Computer.FileSystem.OpenTextFileWriter(logfile, True)
             appLog.WriteLine(Now & " | Exception encountered creating temp directory for the SQLite database backup")
@@ -309,11 +313,12 @@ Public Class BackupRun
 
             MsgBox("An exception was encountered while creating the temp directory for the SQLite backup. A new window will open containing the logfile for this migration attempt, please send this to NorvoRo Support for further assistance.")
             Process.Start("explorer.exe", "/select," & logfile)
+            Exit Sub
         End Try
 
         'cd to temp directory, create config file, specify dump and transfer backup file
         Dim configfile = temp & "\backup.txt"
-        ' sqlite3 dot-commands get forward slashes in the output paths.
+        ' sqlite3 dot-commands get forward slashes in the output paths, quoted for spaces.
         Dim str1 = lfxCopy.Replace("\", "/")
         configfile.Replace("\", "/")
         Try
@@ -322,13 +327,13 @@ Public Class BackupRun
                 SW.WriteLine(".open C:/ProgramData/DordeVex/data/dordevex.db")
                 ' .output stays in effect until changed, so the data-only .dump (INSERTs, no table
                 ' definitions) goes to the SQLite file. Both selects below go to the MySQL file.
-                SW.WriteLine(".output " & str1 & "/DordeVexDumpSQLite.sql")
+                SW.WriteLine(".output """ & str1 & "/DordeVexDumpSQLite.sql""")
                 SW.WriteLine(".dump --data-only")
 
                 ' .mode insert must come before each select; it writes INSERT statements naming
                 ' that table.
                 SW.WriteLine(".mode insert projects")
-                SW.WriteLine(".output " & str1 & "/DordeVexDumpMySQL.sql")
+                SW.WriteLine(".output """ & str1 & "/DordeVexDumpMySQL.sql""")
                 SW.WriteLine("select * from projects;")
                 SW.WriteLine(".mode insert project_data")
                 SW.WriteLine("select * from project_data;")
@@ -370,6 +375,7 @@ Public Class BackupRun
         sqlite3.WaitForExit()
 
         If sqlite3.ExitCode <> 0 Then
+            BackgroundWorker1.CancelAsync()
             appLog = My.Computer.FileSystem.OpenTextFileWriter(logfile, True)
             appLog.WriteLine(Now & " | SQLite database backup failed with Exit Code:" & sqlite3.ExitCode)
             appLog.Close()
@@ -411,8 +417,8 @@ Public Class BackupRun
                     If IO.Directory.Exists(strPath & item) Then
                         CopyDirectory(strPath & item, lfxCopy & item)
                         ' This adds one per folder on top of the per-file counts in CopyDirectory,
-                        ' so the total can pass xFilesCount. For example, 2 folders holding 10
-                        ' files give a count of 11 and a final total of 12, which is 109 percent.
+                        ' as Load counts them. For example, 2 folders holding 10 files give a
+                        ' count of 13 and a final total of 12, which is 92 percent.
                         xFilesTransferred += 1
                         BackgroundWorker1.ReportProgress(CInt(xFilesTransferred / xFilesCount * 100))
                     End If
@@ -430,6 +436,7 @@ Public Class BackupRun
             End While
 
         Catch ex As Exception
+            BackgroundWorker1.CancelAsync()
             appLog = My.Computer.FileSystem.OpenTextFileWriter(logfile, True)
             appLog.WriteLine(Now & " | Exception encountered ")
             appLog.WriteLine(ex.Message)
@@ -438,6 +445,7 @@ Public Class BackupRun
 
             MsgBox("An exception was encountered while checking for an existing backup. A new window will open containing the logfile for this migration attempt, please send this to NorvoRo Support for further assistance.")
             Process.Start("explorer.exe", "/select," & logfile)
+            Application.Exit()
         End Try
 
     End Sub
@@ -465,7 +473,8 @@ Public Class BackupRun
                 CopyDirectory(diCurrDir.FullName, sDestination & "\" & diCurrDir.FullName.Substring(sOriginal.Length))
             Next
         Catch ex As Exception
-
+            ' A subfolder's failure goes on to the caller's catch, which logs it.
+            Throw
         End Try
     End Sub
 

@@ -54,9 +54,10 @@ Public Class RestoreRun
                 ' skipped during the copy.
                 If Directory.Exists(lfxcopy & folderItem) Then
                     ' Plain concatenation, so the separator has to come from a trailing backslash
-                    ' on lfxcopy or a leading one on the folder entry. Example: folders of 40 and
-                    ' 59 files give xFilesCount = 1 + 40 + 59 = 100.
-                    xFilesCount += Directory.GetFiles(lfxcopy & folderItem, "*.*", SearchOption.AllDirectories).Length
+                    ' on lfxcopy or a leading one on the folder entry. The folder itself counts
+                    ' one, as in the copy. Example: folders of 40 and 58 files give xFilesCount =
+                    ' 1 + 41 + 59 = 101.
+                    xFilesCount += Directory.GetFiles(lfxcopy & folderItem, "*.*", SearchOption.AllDirectories).Length + 1
                 End If
             Next
 
@@ -235,6 +236,7 @@ Public Class RestoreRun
             MsgBox("An exception was encountered while creating the new MySQL database tables. A new window will open containing the logfile for this migration attempt, please send this to NorvoRo Support for further assistance.")
             Process.Start("explorer.exe", "/select," & logFile)
             Application.Exit()
+            Exit Sub
         Finally
             ' The connection is closed whether or not the statements succeeded.
             If cn.State = ConnectionState.Open Then
@@ -317,7 +319,8 @@ Public Class RestoreRun
 
             'Create sqlite text file to be used to build DordeVex.db database in C:\ProgramData\DordeVex\data directory
             Dim sqliteTxtFile = sqliteWorkingDir & "\restore.txt"
-            ' The sqlite3 dot-commands are given forward slashes, matching the .open path.
+            ' The sqlite3 dot-commands are given forward slashes, matching the .open path, and a
+            ' quoted path, which may hold spaces.
             Dim asqLocation = lfxcopy.Replace("\", "/")
 
             ' File.Create replaces any restore.txt from an earlier run.
@@ -340,7 +343,7 @@ Public Class RestoreRun
                 sw.WriteLine("CREATE INDEX data_detail on project_data(data_detail);")
                 ' SQLite indexes the whole text column, so no prefix length is given here.
                 sw.WriteLine("CREATE INDEX data_remarks on project_data(data_remarks);")
-                sw.WriteLine(".read " & asqLocation & "/DordeVexDumpSQLite.sql") 'Read the .sql file and add the data to the existing SQLite database
+                sw.WriteLine(".read """ & asqLocation & "/DordeVexDumpSQLite.sql""") 'Read the .sql file and add the data to the existing SQLite database
                 ' Must come after the .read line for the same reason as the MySQL delete: the dump
                 ' is what adds the registration rows.
                 sw.WriteLine("DELETE FROM project_data where data_group = 'REGINFO' AND data_type <> 'USAGE';")
@@ -415,7 +418,7 @@ Public Class RestoreRun
                         CopyDirectory(lfxcopy & folderItem, strPath & folderItem)
 
                         ' Counts one extra unit per folder on top of the per-file counts from
-                        ' CopyDirectory.
+                        ' CopyDirectory, as Load does.
                         xFilesTransferred += 1
                         ' The division is floating point, and the Object result is rounded when
                         ' passed as Integer. Example: 2 / 3 * 100 = 66.67 is reported as 67.
@@ -511,12 +514,13 @@ Public Class RestoreRun
         '  subdirectory.
         ' */
         Try
-            ' Exceptions from subdirectories are caught here and never reach the handler in
-            ' DordevexContentRestore, so they are not logged.
+            ' Exceptions from subdirectories are thrown on to the handler in
+            ' DordevexContentRestore, which logs them.
             For Each MyDirectory In oDir.GetDirectories()
                 CopyDirectory(MyDirectory.FullName, sDestination & "\" & MyDirectory.FullName.Substring(sOriginal.Length))
             Next
         Catch excpt As Exception
+            Throw
         End Try
 
     End Sub

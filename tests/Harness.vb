@@ -21,12 +21,14 @@ Friend Module Harness
     Public ReadOnly Property Stubs As String = Path.GetFullPath(Path.Combine(AppContext.BaseDirectory, "../../../../stubs"))
 
     ''' <summary>
-    ''' Drops the forms of an earlier test, closing each log writer first, and its answers still
-    ''' waiting, and makes a new installation folder (dordevex.vlx, data\ibdata1), in place of the
-    ''' last one, the current folder. Returns its path.
+    ''' Drops the forms of an earlier test, closing each log writer first, its answers still
+    ''' waiting and the quit that its Application.Exit posted, and makes a new installation folder
+    ''' (dordevex.vlx, data\ibdata1), in place of the last one, the current folder. The folder's
+    ''' name holds a space. Returns its path.
     ''' </summary>
     Public Function NewInstallation() As String
         If answerer IsNot Nothing AndAlso Not answerer.HasExited Then answerer.Kill()
+        Application.DoEvents()
         For Each form As Object In {Forms.m_RestoreRun, Forms.m_Restore, Forms.m_BackupRun, Forms.m_Backup, Forms.m_Welcome}
             If form IsNot Nothing Then form.appLog.Close()
         Next
@@ -35,7 +37,7 @@ Friend Module Harness
         Forms.BackupRun = Nothing
         Forms.Backup = Nothing
         Forms.Welcome = Nothing
-        Dim folder = Path.Combine(Path.GetTempPath(), "LocalDataMigrationTest")
+        Dim folder = Path.Combine(Path.GetTempPath(), "LocalDataMigration Test")
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Directory.CreateDirectory(Path.Combine(folder, "data"))
         File.WriteAllText(Path.Combine(folder, "dordevex.vlx"), "")
@@ -43,6 +45,18 @@ Friend Module Harness
         Environment.CurrentDirectory = folder
         Return folder
     End Function
+
+    ''' <summary>
+    ''' Runs the program in a process of its own, in the current folder, as the user starts it, for
+    ''' the paths that end it with Application.Exit from a worker thread; fails unless it ends
+    ''' within a minute.
+    ''' </summary>
+    Public Sub RunTheProgram()
+        Dim program = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppContext.BaseDirectory, "LocalDataMigration.exe") & """") With {.UseShellExecute = False})
+        Dim ended = program.WaitForExit(60000)
+        If Not ended Then program.Kill()
+        Xunit.Assert.True(ended)
+    End Sub
 
     ''' <summary>Runs a shell command and returns its standard output; fails on a non-zero exit.</summary>
     Public Function Shell(command As String, Optional input As String = "") As String
@@ -90,13 +104,5 @@ Friend Module Harness
             "  id=$(xdotool search --onlyvisible --name '^OK$' | head -n 1); [ -n ""$id"" ] && xdotool mousemove --window ""$id"" 5 5 click 1; sleep 0.5" & vbLf &
             "done" & vbLf)
         answerer.StandardInput.Close()
-    End Sub
-
-    ''' <summary>Lets the form's messages run until its background worker has finished.</summary>
-    Public Sub WaitFor(worker As System.ComponentModel.BackgroundWorker)
-        Do While worker.IsBusy
-            Application.DoEvents()
-            Thread.Sleep(20)
-        Loop
     End Sub
 End Module

@@ -56,20 +56,28 @@ Public Class MysqlTests
     Sub RestoreRebuildsTheTablesFromTheDumpWithoutRegistrationRows()
         NewInstallation()
         NewSqliteDb(ProjectsTable)
-        Mysql("DROP TABLE IF EXISTS projects, project_data; CREATE TABLE projects (project_number char(12)); INSERT INTO projects VALUES ('OLD');")
+        Mysql("DROP TABLE IF EXISTS projects, project_data;" & ProjectsTable & ProjectDataTable & "INSERT INTO projects (project_number) VALUES ('OLD');")
         Forms.Welcome.Show()
         Directory.CreateDirectory(Forms.Welcome.lfxCopy)
         File.WriteAllText(Forms.Welcome.dbExportMysql, Rows)
         Forms.Restore.appLog.Close()
-        Forms.Restore.odbcDriver = Driver
+        Forms.Restore.odbcDriver = "No Such Driver"
         Forms.RestoreRun.appLog.Close()
+        Forms.RestoreRun.BackgroundWorker1.WorkerSupportsCancellation = True
+        Dim mysqlRestore = GetType(RestoreRun).GetMethod("MysqlRestore", BindingFlags.NonPublic Or BindingFlags.Instance)
 
-        GetType(RestoreRun).GetMethod("MysqlRestore", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Forms.RestoreRun, Nothing)
+        ' Tables that cannot be made, through a driver that is not there, stop it before the import.
+        Answer("OK")
+        mysqlRestore.Invoke(Forms.RestoreRun, Nothing)
+        Assert.Equal("OLD" & vbLf, Mysql("SELECT project_number FROM projects;"))
+
+        Forms.RestoreRun.odbcDriver = Driver
+        mysqlRestore.Invoke(Forms.RestoreRun, Nothing)
 
         Assert.Equal("P1" & vbLf, Mysql("SELECT project_number FROM projects;"))
         Assert.Equal("USAGE" & vbTab & "kept" & vbLf & "TREE" & vbTab & "oak" & vbLf,
                      Mysql("SELECT data_type, data_remarks FROM project_data ORDER BY data_type DESC;"))
-        Assert.Contains("data_psi", Mysql("SHOW CREATE TABLE project_data;"))
+        Assert.Contains("KEY `data_remarks`", Mysql("SHOW CREATE TABLE project_data;"))
     End Sub
 
     Private Function CountOf(text As String, within As String) As Integer

@@ -10,6 +10,11 @@ Public Class SqliteTests
         Next
     End Sub
 
+    ''' <summary>Makes a socket, a file that cannot be opened for reading, at the given path.</summary>
+    Private Shared Sub WriteSocket(path As String)
+        Shell("python3 -c ""import socket; socket.socket(socket.AF_UNIX).bind('" & path & "')""")
+    End Sub
+
     <Fact>
     Sub BackupDumpsTheDatabaseAndCopiesTheContent()
         Dim folder = NewInstallation()
@@ -17,14 +22,11 @@ Public Class SqliteTests
                    "DordeVexCopy/Fonts/stale.shx", "from an earlier backup")
         ' The backup takes a database of 15000 bytes or less as empty.
         NewSqliteDb(ProjectsTable & ProjectDataTable & Rows & "INSERT INTO project_data (data_remarks) VALUES (hex(zeroblob(8000)));")
-        Forms.Welcome.Show()
-        Answer("No")
-        Forms.Backup.Show()
-        Assert.Equal("SQLITE", Forms.Backup.dbSelection)
+        Forms.Welcome.appLog.Close()
 
-        Answer("Yes", "OK")
-        Forms.Backup.NextButton_Click(Nothing, EventArgs.Empty)
-        WaitFor(Forms.BackupRun.BackgroundWorker1)
+        ' Single user; Yes to overwrite the earlier backup.
+        Answer("Next", "No", "Backup", "Yes", "OK")
+        RunTheProgram()
 
         Dim copy = Path.Combine(folder, "DordeVexCopy")
         Dim data = File.ReadAllText(Path.Combine(copy, "DordeVexDumpSQLite.sql"))
@@ -47,14 +49,11 @@ Public Class SqliteTests
                    "DordeVexCopy/DordeVexDumpMySQL.sql", Rows, "DordeVexCopy/DordeVexDumpSQLite.sql", Rows,
                    "DordeVexCopy/Admin/a.txt", "admin", "DordeVexCopy/Blocks/trees/oak.dwg", "oak", "DordeVexCopy/_install_.xml", "<install/>")
         NewSqliteDb(ProjectsTable & "INSERT INTO projects (project_number) VALUES ('OLD');")
-        Answer("Yes", "No", "Yes")
-        Forms.Welcome.Show()
-        Forms.Restore.Show()
-        Assert.Equal("SQLITE", Forms.Restore.dbSelection)
+        Forms.Welcome.appLog.Close()
 
-        Answer("Yes", "OK")
-        Forms.Restore.NextButton_Click(Nothing, EventArgs.Empty)
-        WaitFor(Forms.RestoreRun.BackgroundWorker1)
+        ' Restore, single user, on the destination system.
+        Answer("Yes", "No", "Yes", "Next", "Restore", "Yes", "OK")
+        RunTheProgram()
 
         Dim db = Forms.Welcome.sqliteDb.Replace("\", "/")
         Assert.Equal("P1" & vbLf, Shell("sqlite3 '" & db & "' 'SELECT project_number FROM projects;'"))
@@ -80,12 +79,59 @@ Public Class SqliteTests
         ' The program ends at the failure's message box, from the restore's worker thread: it runs in
         ' a process of its own, as the user starts it.
         Answer("Yes", "No", "Yes", "Next", "Restore", "Yes", "OK")
-        Dim program = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppContext.BaseDirectory, "LocalDataMigration.exe") & """") With {.UseShellExecute = False})
-        Dim ended = program.WaitForExit(60000)
-        If Not ended Then program.Kill()
-        Assert.True(ended)
+        RunTheProgram()
 
         Assert.Contains("SQLite database restore process exited with Exit Code: 1", File.ReadAllText(Forms.Welcome.logfile))
         Assert.Equal("old", File.ReadAllText(Path.Combine(folder, "Admin", "a.txt")))
+    End Sub
+
+    <Fact>
+    Sub BackupThatCannotCopyANestedFileLogsItAndDoesNotComplete()
+        Dim folder = NewInstallation()
+        WriteFiles(folder, "Admin/a.txt", "admin", "Blocks/trees/oak.dwg", "oak")
+        WriteSocket("Blocks/trees/pine.sock")
+        NewSqliteDb(ProjectsTable & ProjectDataTable & "INSERT INTO projects (project_descrip) VALUES (hex(zeroblob(8000)));")
+        Forms.Welcome.appLog.Close()
+
+        Answer("Next", "No", "Backup", "OK")
+        RunTheProgram()
+
+        Dim log = File.ReadAllText(Forms.Welcome.logfile)
+        Assert.Contains("Exception encountered", log)
+        Assert.DoesNotContain("Backup process complete", log)
+    End Sub
+
+    <Fact>
+    Sub BackupAnsweredNoToOverwriteKeepsTheEarlierBackup()
+        Dim folder = NewInstallation()
+        WriteFiles(folder, "Admin/a.txt", "admin",
+                   "DordeVexCopy/DordeVexDumpMySQL.sql", "earlier", "DordeVexCopy/DordeVexDumpSQLite.sql", "earlier")
+        NewSqliteDb(ProjectsTable & "INSERT INTO projects (project_descrip) VALUES (hex(zeroblob(8000)));")
+        Forms.Welcome.appLog.Close()
+
+        ' No to the restore, to multi-user and to the overwrite; the program then starts itself again,
+        ' and that one is ended here.
+        Answer("No", "Next", "No", "Backup", "No")
+        RunTheProgram()
+        Shell("pkill -f 'net48/LocalDataMigration.exe'; true")
+
+        Assert.Equal("earlier", File.ReadAllText(Path.Combine(folder, "DordeVexCopy", "DordeVexDumpMySQL.sql")))
+        Assert.Equal("earlier", File.ReadAllText(Path.Combine(folder, "DordeVexCopy", "DordeVexDumpSQLite.sql")))
+        Assert.False(Directory.Exists(Path.Combine(folder, "DordeVexCopy", "Admin")))
+    End Sub
+
+    <Fact>
+    Sub RestoreThatCannotCopyANestedFileBackLogsIt()
+        Dim folder = NewInstallation()
+        WriteFiles(folder, "DordeVexCopy/DordeVexDumpMySQL.sql", Rows, "DordeVexCopy/DordeVexDumpSQLite.sql", Rows,
+                   "DordeVexCopy/Blocks/trees/oak.dwg", "oak")
+        WriteSocket("DordeVexCopy/Blocks/trees/pine.sock")
+        NewSqliteDb(ProjectsTable)
+        Forms.Welcome.appLog.Close()
+
+        Answer("Yes", "No", "Yes", "Next", "Restore", "Yes", "OK")
+        RunTheProgram()
+
+        Assert.Contains("Exception encountered while restoring F/X Server content", File.ReadAllText(Forms.Welcome.logfile))
     End Sub
 End Class
