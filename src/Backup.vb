@@ -264,37 +264,31 @@ Public Class Backup
     ''' </summary>
     Function ODBCDriverCheck() 'get and confirm the odbc driver listed in the registry
 
-        Dim check As New List(Of String)
         Dim KeyName As String = "SOFTWARE\ODBC\ODBCINST.INI"
         Dim baseReg As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-        Dim baseReg2 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-        Dim odbcreg As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-        baseReg2 = baseReg.OpenSubKey(KeyName)
-        Dim RegValueName As String
+        Dim odbcinstReg As RegistryKey = baseReg.OpenSubKey(KeyName)
+        Dim driverKeyName As String
         Dim subkey As String
 
-        For Each subkey In baseReg2.GetSubKeyNames()
+        For Each subkey In odbcinstReg.GetSubKeyNames()
 
             ' ToString returns the full key path, which ends in the driver name, so the search
             ' text is matched against that path. The match is case-sensitive.
-            Using driverKey As RegistryKey = baseReg2.OpenSubKey(subkey, False)
-                RegValueName = driverKey.ToString
+            Using driverKey As RegistryKey = odbcinstReg.OpenSubKey(subkey, False)
+                driverKeyName = driverKey.ToString
             End Using
 
-            If RegValueName <> "" Then 'perform a loop to find a subkey with the figure                
+            If driverKeyName <> "" Then 'perform a loop to find a subkey with the figure                
 
-                Dim checkString As String = "MySQL ODBC"
-
-                If RegValueName.IndexOf(checkString) <> -1 Then
+                If driverKeyName.IndexOf("MySQL ODBC") <> -1 Then
                     odbcDriver = subkey 'give full name of the listed driver to odbcDriver variable
                 End If
 
             End If
 
         Next
-        baseReg2.Close()
+        odbcinstReg.Close()
         baseReg.Close()
-        odbcreg.Close()
 
         Return odbcDriver
 

@@ -140,32 +140,28 @@ Public Class Restore
     ''' nothing matches, the field keeps its earlier value, which is Nothing on first use.
     ''' </summary>
     Function ODBCDriverCheck()
-        Dim results As New List(Of String)
         Const subKey As String = "SOFTWARE\ODBC\ODBCINST.INI"
 
-        Dim x64BaseOpenBaseKEy As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-        Dim x64BaseOpenbaseKey2 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-        RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
+        Dim x64BaseKey As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
+        Dim odbcinstKey As RegistryKey = x64BaseKey.OpenSubKey(subKey)
         Dim subKeyCheck As String
         Dim subkeyName As String
-        x64BaseOpenbaseKey2 = x64BaseOpenBaseKEy.OpenSubKey(subKey)
 
-        For Each subkeyName In x64BaseOpenbaseKey2.GetSubKeyNames()
+        For Each subkeyName In odbcinstKey.GetSubKeyNames()
             ' RegistryKey.ToString returns the full key path, so the test below sees the subkey
             ' name prefixed by its parents.
-            Using driverKey As RegistryKey = x64BaseOpenbaseKey2.OpenSubKey(subkeyName, False)
+            Using driverKey As RegistryKey = odbcinstKey.OpenSubKey(subkeyName, False)
                 subKeyCheck = driverKey.ToString()
             End Using
 
             If subKeyCheck <> "" Then
-                Dim s As String = "MySQL ODBC"
-                If (subKeyCheck.IndexOf(s) <> -1) Then
+                If (subKeyCheck.IndexOf("MySQL ODBC") <> -1) Then
                     odbcDriver = subkeyName
                 End If
             End If
         Next
-        x64BaseOpenbaseKey2.Close()
-        x64BaseOpenBaseKEy.Close()
+        odbcinstKey.Close()
+        x64BaseKey.Close()
 
         Return odbcDriver
     End Function
