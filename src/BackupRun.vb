@@ -233,17 +233,16 @@ Public Class BackupRun
 
     Sub MysqlBackup()
 
-        Dim mysql32 As New Process
-        mysql32.StartInfo.FileName = "cmd.exe"
-        mysql32.StartInfo.UseShellExecute = False
-        mysql32.StartInfo.WorkingDirectory = mysqlInstPath & "\bin"
-        mysql32.StartInfo.CreateNoWindow = True
-        mysql32.StartInfo.RedirectStandardInput = True
-        mysql32.StartInfo.RedirectStandardOutput = True
-        mysql32.Start()
+        Dim mysqlProc As New Process
+        mysqlProc.StartInfo.FileName = "cmd.exe"
+        mysqlProc.StartInfo.UseShellExecute = False
+        mysqlProc.StartInfo.WorkingDirectory = mysqlInstPath & "\bin"
+        mysqlProc.StartInfo.CreateNoWindow = True
+        mysqlProc.StartInfo.RedirectStandardInput = True
+        mysqlProc.StartInfo.RedirectStandardOutput = True
+        mysqlProc.Start()
 
-        Dim input As StreamWriter = mysql32.StandardInput
-        Dim output As StreamReader = mysql32.StandardOutput
+        Dim input As StreamWriter = mysqlProc.StandardInput
 
 
         Try
@@ -258,20 +257,20 @@ Public Class BackupRun
             ' Closing stdin ends cmd's input, so cmd exits after running both lines and
             ' WaitForExit can return.
             input.Close()
-            mysql32.WaitForExit()
+            mysqlProc.WaitForExit()
 
-            If mysql32.ExitCode <> 0 Then
-            BackgroundWorker1.CancelAsync()
+            If mysqlProc.ExitCode <> 0 Then
+                BackgroundWorker1.CancelAsync()
                 appLog = My.Computer.FileSystem.OpenTextFileWriter(logfile, True)
-                appLog.WriteLine(Now & " | MySQL database backup failed with Exit Code:" & mysql32.ExitCode)
+                appLog.WriteLine(Now & " | MySQL database backup failed with Exit Code:" & mysqlProc.ExitCode)
                 appLog.Close()
 
-                MsgBox("The MySQL database backup failed with Exit Code: " & mysql32.ExitCode & ". A new window will open containing the logfile for this migration attempt, please send this to NorvoRo Support for further assistance.")
+                MsgBox("The MySQL database backup failed with Exit Code: " & mysqlProc.ExitCode & ". A new window will open containing the logfile for this migration attempt, please send this to NorvoRo Support for further assistance.")
                 Process.Start("explorer.exe", "/select," & logfile)
                 Application.Exit()
             End If
 
-            mysql32.Close()
+            mysqlProc.Close()
 
         Catch ex As Exception
             ' CancelAsync sets CancellationPending, so DoWork skips the content copy and ends the
@@ -319,7 +318,7 @@ Public Class BackupRun
         'cd to temp directory, create config file, specify dump and transfer backup file
         Dim configfile = temp & "\backup.txt"
         ' sqlite3 dot-commands get forward slashes in the output paths, quoted for spaces.
-        Dim str1 = lfxCopy.Replace("\", "/")
+        Dim dumpFolder = lfxCopy.Replace("\", "/")
         configfile.Replace("\", "/")
         Try
             Using SW As StreamWriter = New StreamWriter(File.Create(configfile))
@@ -327,13 +326,13 @@ Public Class BackupRun
                 SW.WriteLine(".open C:/ProgramData/DordeVex/data/dordevex.db")
                 ' .output stays in effect until changed, so the data-only .dump (INSERTs, no table
                 ' definitions) goes to the SQLite file. Both selects below go to the MySQL file.
-                SW.WriteLine(".output """ & str1 & "/DordeVexDumpSQLite.sql""")
+                SW.WriteLine(".output """ & dumpFolder & "/DordeVexDumpSQLite.sql""")
                 SW.WriteLine(".dump --data-only")
 
                 ' .mode insert must come before each select; it writes INSERT statements naming
                 ' that table.
                 SW.WriteLine(".mode insert projects")
-                SW.WriteLine(".output """ & str1 & "/DordeVexDumpMySQL.sql""")
+                SW.WriteLine(".output """ & dumpFolder & "/DordeVexDumpMySQL.sql""")
                 SW.WriteLine("select * from projects;")
                 SW.WriteLine(".mode insert project_data")
                 SW.WriteLine("select * from project_data;")
@@ -366,7 +365,6 @@ Public Class BackupRun
         sqlite3.Start()
 
         Dim input As StreamWriter = sqlite3.StandardInput
-        Dim output As StreamReader = sqlite3.StandardOutput
 
         ' The config file is fed to sqlite3 as standard input. The working directory is temp, so
         ' the sqlite3.exe extracted there is the one that runs.
@@ -409,10 +407,10 @@ Public Class BackupRun
     Sub DordevexContentBackup()
 
         Try
-            Dim f As Boolean = False
+            Dim done As Boolean = False
             ' The loop body runs at most once: f is set at the end, and Exit While leaves early on
             ' cancellation.
-            While (Not BackgroundWorker1.CancellationPending And f = False)
+            While (Not BackgroundWorker1.CancellationPending And done = False)
                 For Each item In folders
                     If IO.Directory.Exists(strPath & item) Then
                         CopyDirectory(strPath & item, lfxCopy & item)
@@ -432,7 +430,7 @@ Public Class BackupRun
                     File.Copy(Path.Combine(strPath, "_install_.xml"),
                     Path.Combine(lfxCopy, "_install_.xml"))
                 End If
-                f = True
+                done = True
             End While
 
         Catch ex As Exception
@@ -483,7 +481,7 @@ Public Class BackupRun
         Dim Result As MsgBoxResult = MsgBox("Do you want to cancel the backup process?", MsgBoxStyle.YesNo, "Cancel Backup")
         Select Case Result
             Case MsgBoxResult.Yes
-                BackgroundWorker1.CancelAsync()
+            BackgroundWorker1.CancelAsync()
                 ' The application exits here instead of waiting for the worker to finish.
                 BackgroundWorker1.Dispose()
                 Application.Exit()

@@ -31,7 +31,7 @@ Public Class RestoreRun
 
     Private Sub RestoreRun_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
-            Me.Icon = My.Resources.Resources.DordeVex_light
+            Me.Icon = My.Resources.DordeVex_light
             Me.CenterToParent()
 
             'Log entry indicating start of Restore process
@@ -260,7 +260,6 @@ Public Class RestoreRun
         mysqlProc.Start()
 
         Dim stdIn As StreamWriter = mysqlProc.StandardInput
-        Dim stdOut As StreamReader = mysqlProc.StandardOutput
 
         'Import database dump into dordevex database
         stdIn.WriteLine("mysql --password=YOUR_MYSQL_PASSWORD --user=root dordevex < """ & Path.Combine(lfxcopy, "DordeVexDumpMySQL.sql") & """")
@@ -321,7 +320,7 @@ Public Class RestoreRun
             Dim sqliteTxtFile = sqliteWorkingDir & "\restore.txt"
             ' The sqlite3 dot-commands are given forward slashes, matching the .open path, and a
             ' quoted path, which may hold spaces.
-            Dim asqLocation = lfxcopy.Replace("\", "/")
+            Dim dumpFolder = lfxcopy.Replace("\", "/")
 
             ' File.Create replaces any restore.txt from an earlier run.
             Using sw As StreamWriter = New StreamWriter(File.Create(sqliteTxtFile))
@@ -343,7 +342,7 @@ Public Class RestoreRun
                 sw.WriteLine("CREATE INDEX data_detail on project_data(data_detail);")
                 ' SQLite indexes the whole text column, so no prefix length is given here.
                 sw.WriteLine("CREATE INDEX data_remarks on project_data(data_remarks);")
-                sw.WriteLine(".read """ & asqLocation & "/DordeVexDumpSQLite.sql""") 'Read the .sql file and add the data to the existing SQLite database
+                sw.WriteLine(".read """ & dumpFolder & "/DordeVexDumpSQLite.sql""") 'Read the .sql file and add the data to the existing SQLite database
                 ' Must come after the .read line for the same reason as the MySQL delete: the dump
                 ' is what adds the registration rows.
                 sw.WriteLine("DELETE FROM project_data where data_group = 'REGINFO' AND data_type <> 'USAGE';")
@@ -361,7 +360,6 @@ Public Class RestoreRun
             sqliteProc.Start()
 
             Dim sqliteIn As StreamWriter = sqliteProc.StandardInput
-            Dim sqliteOut As StreamReader = sqliteProc.StandardOutput
 
             ' cmd looks in the current directory before PATH, so the sqlite3.exe written to the
             ' working directory is the one run. The script path is quoted so a temp path with
