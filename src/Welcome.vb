@@ -106,10 +106,10 @@ Public Class Welcome
         End If
     End Sub
     Private Sub CancellationButton_Click(sender As Object, e As EventArgs) Handles CancellationButton.Click
-        Dim exit_x As MsgBoxResult
-        exit_x = MsgBox("Do you want to cancel the backup/restore process?", MsgBoxStyle.YesNo, "Cancel Backup/Restore?")
+        Dim exitAnswer As MsgBoxResult
+        exitAnswer = MsgBox("Do you want to cancel the backup/restore process?", MsgBoxStyle.YesNo, "Cancel Backup/Restore?")
         ' Any answer but Yes returns to the wizard.
-        If exit_x <> vbYes Then
+        If exitAnswer <> vbYes Then
             Exit Sub
         Else
             Application.Exit()
@@ -417,9 +417,9 @@ Public Class Welcome
                                    "can only proceed with SQLite.", MsgBoxStyle.YesNo, "MySQL database not found")
                         Select Case locateDb
                             Case vbYes
-                                Using fbd As OpenFileDialog = New OpenFileDialog()
-                                    If fbd.ShowDialog() = DialogResult.OK Then
-                                        mysqlDb = fbd.FileName
+                                Using fileDialog As OpenFileDialog = New OpenFileDialog()
+                                    If fileDialog.ShowDialog() = DialogResult.OK Then
+                                        mysqlDb = fileDialog.FileName
                                         mysqlFileName = Path.GetFileName(mysqlDb)
                                         ' Only the file name is checked, not the contents. A
                                         ' wrongly named pick clears mysqlDb but keeps its name,
@@ -442,9 +442,9 @@ Public Class Welcome
                                    MsgBoxStyle.YesNo, "Incorrect File Selected")
                         Select Case locateDb
                             Case vbYes
-                                Using fbd As OpenFileDialog = New OpenFileDialog()
-                                    If fbd.ShowDialog() = DialogResult.OK Then
-                                        mysqlDb = fbd.FileName
+                                Using fileDialog As OpenFileDialog = New OpenFileDialog()
+                                    If fileDialog.ShowDialog() = DialogResult.OK Then
+                                        mysqlDb = fileDialog.FileName
                                         mysqlFileName = Path.GetFileName(mysqlDb)
                                         If mysqlFileName <> "ibdata1" Then
                                             mysqlDb = Nothing
