@@ -173,7 +173,6 @@ Public Class Restore
         If warningDialogResult = MsgBoxResult.Yes Then
             RestoreRun.Show()
             Me.Hide()
-        Else
         End If
 
     End Sub
@@ -193,7 +192,6 @@ Public Class Restore
         Dim cancelBackupDialogResult = MsgBox("Do you want to cancel the backup/restore process?", MsgBoxStyle.YesNo, "Cancel Backup/Restore?")
         If cancelBackupDialogResult = MsgBoxResult.Yes Then
             Application.Exit()
-        Else
         End If
     End Sub
 End Class
