@@ -408,8 +408,8 @@ Public Class BackupRun
 
         Try
             Dim done As Boolean = False
-            ' The loop body runs at most once: f is set at the end, and Exit While leaves early on
-            ' cancellation.
+            ' The loop body runs at most once: done is set at the end, and Exit While leaves early
+            ' on cancellation.
             While (Not BackgroundWorker1.CancellationPending And done = False)
                 For Each item In folders
                     If IO.Directory.Exists(strPath & item) Then
@@ -481,7 +481,7 @@ Public Class BackupRun
         Dim Result As MsgBoxResult = MsgBox("Do you want to cancel the backup process?", MsgBoxStyle.YesNo, "Cancel Backup")
         Select Case Result
             Case MsgBoxResult.Yes
-            BackgroundWorker1.CancelAsync()
+                BackgroundWorker1.CancelAsync()
                 ' The application exits here instead of waiting for the worker to finish.
                 BackgroundWorker1.Dispose()
                 Application.Exit()
